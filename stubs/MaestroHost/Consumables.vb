@@ -47,7 +47,7 @@ Namespace CaliperLifeSciences.Shared.Consumables
     End Class
 
     Public Class clsConsumablesAPI
-        Public Shared ReadOnly DatabaseFile As String = Path.Combine(Path.GetDirectoryName(GetType(clsConsumablesAPI).Assembly.Location), "Consumables.csv")
+        Public Shared ReadOnly DatabaseFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Consumables.csv")
 
         ''' <summary>Fills list with entries 1 to n; index 0 and index n + 1 stay empty.</summary>
         Public Sub Get_All_Consumables(ByRef list() As clsConsumable)
