@@ -1,10 +1,6 @@
 Imports System.Drawing
 Imports Modified_TruSEQ_DNA_Library_PrepMacros.vbproj
 
-' Under Mono a modal dialog disables the forms of every thread, and WhenShown(Of Form) takes any
-' open form, so dialog tests of different classes must not run at the same time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 Public Class DialogTests
     ''' <summary>The visible form of type T that another thread shows, waited for up to 10 s.</summary>
     Private Shared Function Shown(Of T As Form)() As T

@@ -1,5 +1,9 @@
 Imports Modified_TruSEQ_DNA_Library_PrepMacros.vbproj
 
+' Under Mono a modal dialog disables the forms of every thread, and WhenShown(Of Form) takes any
+' open form, so dialog tests of different classes must not run at the same time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Joins Maestro to the host stand-in as the runner does, and drives the dialogs it opens.</summary>
 Public Module Host
     ''' <summary>A new Maestro with the protocol lines run against it.</summary>
