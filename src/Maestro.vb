@@ -2260,6 +2260,13 @@ Public NotInheritable Class Maestro
         Return LidPresentAtLocations
     End Function
 
+    Private Function GetStackedConsumablesAtLocation(ByVal location As String) As Integer
+        Dim majorStep As Integer
+
+        majorStep = CInt(Me.GetGlobalVariableValue("g_MajorStep"))
+        Return m_DeckPopulation.DeckList(majorStep).DeckLayoutList(m_DeckPopulation.LookupDeckNumber(location)).NumberOfStackedConsumables
+    End Function
+
     Public Sub VisionTips()
         Try
             _vExec.TipDetect()
