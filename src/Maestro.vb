@@ -2855,9 +2855,9 @@ Public NotInheritable Class Maestro
         End If
 
         ' Fallback search for the first entry in row 0 or 1 that has no conflict and still has
-        ' boxes. GenerateDeckList inserts A1 to D1 before A0 to D0, so row 1 comes first in
-        ' enumeration.
-        If m_DeckInfoList(m_PickDeckID).IsConflict = True Or m_DeckInfoList(m_PickDeckID).NumStackedPlates = 0 Then
+        ' boxes, also taken for an empty pick dropped above. GenerateDeckList inserts A1 to D1
+        ' before A0 to D0, so row 1 comes first in enumeration.
+        If Not m_DeckInfoList.ContainsKey(m_PickDeckID) OrElse (m_DeckInfoList(m_PickDeckID).IsConflict = True Or m_DeckInfoList(m_PickDeckID).NumStackedPlates = 0) Then
             Dim InitialTipBoxLoc As String = m_PickDeckID
 
             For Each Pair As KeyValuePair(Of String, CDeckInfo) In m_DeckInfoList
