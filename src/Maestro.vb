@@ -1206,7 +1206,7 @@ Public NotInheritable Class Maestro
         End If
 
         If m_PlateList.Count <= 0 Then
-            Me.SetLocalVariableValue("g_ApplicationAborted", "true")
+            Me.SetGlobalVariableValue("g_ApplicationAborted", True)
             RaiseErrorFromVSTA(-9999, _
                                "Maestro Class in VSTA::GetColAndRowByReagentColumn(): ", _
                                "No plat layout defined.")
@@ -1216,7 +1216,7 @@ Public NotInheritable Class Maestro
         DeckID = CStr(GetParameterVariableValue("p_AspirateDeckID"))
 
         If DeckID.Equals(String.Empty) Then
-            Me.SetLocalVariableValue("g_ApplicationAborted", "true")
+            Me.SetGlobalVariableValue("g_ApplicationAborted", True)
             RaiseErrorFromVSTA(-9999, _
                                "Maestro Class in VSTA::GetColAndRowByReagentColumn(): ", _
                                "Unable to determine reagent deck ID. Please check your input parameter - p_PlateName.")
@@ -1238,7 +1238,7 @@ Public NotInheritable Class Maestro
                 Try
                     InputVol = Convert.ToDecimal(GetParameterVariableValue("p_AspirateVolume"))
                 Catch ex As Exception
-                    Me.SetLocalVariableValue("g_ApplicationAborted", "true")
+                    Me.SetGlobalVariableValue("g_ApplicationAborted", True)
                     RaiseErrorFromVSTA(-9999, _
                                        "Maestro Class in VSTA::GetColAndRowByReagentColumn(): ", _
                                        "Invalid input volumne. Please check your input parameter - p_AspirateVolume.")
@@ -1251,7 +1251,7 @@ Public NotInheritable Class Maestro
                     Me.SetLocalVariableValue("l_Col", ColNum)
                     Me.SetLocalVariableValue("l_AspirateColStart", StartCol)
                 Else
-                    Me.SetLocalVariableValue("g_ApplicationAborted", "true")
+                    Me.SetGlobalVariableValue("g_ApplicationAborted", True)
                     RaiseErrorFromVSTA(-9999, _
                                        "Maestro Class in VSTA::GetColAndRowByReagentColumn(): ", _
                                        ReturnErrorMessage)
