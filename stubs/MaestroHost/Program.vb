@@ -52,6 +52,7 @@ Namespace MaestroHost
                     Dim consumable = database.FirstOrDefault(Function(c) c IsNot Nothing AndAlso c.ConsumableName = consumableName)
                     If consumable Is Nothing Then Throw New ArgumentException("Consumable '" & consumableName & "' is not in the consumables database.")
                     app.AddDeckMaterialToNamedLayout(location, consumable, value.Substring(value.IndexOf(","c) + 1).Trim(), name)
+                Case "scene" : Camera.Of(app).SetScene(rest)
                 Case "run"
                     app.MacroParameterInputs = rest.Substring(name.Length).Trim()
                     Dim macro As MethodInfo = app.GetType().GetMethod(name, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase, Nothing, Type.EmptyTypes, Nothing)
