@@ -7,8 +7,12 @@
 Public Class LEXdlg_Delay_Time_dialog
     Inherits Form
 
-    ''' <summary>Seconds to count down, as text.</summary>
-    Public TimeRemain As String
+    ''' <summary>Seconds to count down, as text; a value that is not a number throws here.</summary>
+    Public WriteOnly Property TimeRemain As String
+        Set(ByVal value As String)
+            m_Seconds = CInt(value)
+        End Set
+    End Property
     Public DelayTimeTitle As String
     Public StopDelay As Boolean
 
@@ -30,7 +34,6 @@ Public Class LEXdlg_Delay_Time_dialog
 
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         Text = DelayTimeTitle
-        m_Seconds = CInt(TimeRemain)
         ShowTimeLeft()
         m_Timer.Start()
         MyBase.OnLoad(e)

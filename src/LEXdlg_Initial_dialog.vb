@@ -15,7 +15,7 @@ Public Class LEXdlg_Initial_dialog
                                      .Font = New Font(Font.FontFamily, 20, FontStyle.Bold)}
         Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 40, .FlowDirection = FlowDirection.RightToLeft}
         buttons.Controls.Add(New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .TabIndex = 1})
-        buttons.Controls.Add(New Button With {.Text = "Continue", .DialogResult = DialogResult.OK})
+        buttons.Controls.Add(New Button With {.Text = "Continue", .DialogResult = DialogResult.OK, .TabIndex = 0})
         Controls.AddRange({phase, lbl_ReleaseID, buttons})
     End Sub
 End Class

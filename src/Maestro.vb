@@ -700,13 +700,19 @@ Public NotInheritable Class Maestro
     ''' <summary>
     ''' Any earlier permanent display is closed first, so at most one runs. It shows no buttons and
     ''' stays up until LEX_ClosePermanentDisplay aborts its thread. As a background thread it does
-    ''' not keep the process alive.
+    ''' not keep the process alive. It returns once the dialog is shown and its thread owns its window
+    ''' (InvokeRequired; under Mono, Visible and Created turn True before that), so the next macro
+    ''' finds it.
     ''' </summary>
     Private Sub LEX_ShowPermanentDisplay(ByVal text As String)
         Call LEX_ClosePermanentDisplay()
         permanentDisplayThread = New Thread(AddressOf LEX_ShowDialogWithSingleLineTextFromObject)
         permanentDisplayThread.IsBackground = True 'makes the thread a background thread - daemon thread
+        workDialog = Nothing
         permanentDisplayThread.Start(text)
+        Do While permanentDisplayThread.IsAlive AndAlso (workDialog Is Nothing OrElse Not workDialog.Visible OrElse Not workDialog.InvokeRequired)
+            Thread.Sleep(10)
+        Loop
     End Sub
 
     Public Sub LEX_ShowInitialDialog()

@@ -16,7 +16,7 @@ Public Class frmDeckSetup
         AddHandler abortButton.Click, Sub() IsAbort = True
         Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 40, .FlowDirection = FlowDirection.RightToLeft}
         buttons.Controls.Add(abortButton)
-        buttons.Controls.Add(New Button With {.Text = "Start", .DialogResult = DialogResult.OK})
+        buttons.Controls.Add(New Button With {.Text = "Start", .DialogResult = DialogResult.OK, .TabIndex = 0})
         Controls.AddRange({name, buttons})
     End Sub
 End Class

@@ -26,7 +26,7 @@ Public Class frmDeckSetupScreen
         AddHandler m_PreviousButton.Click, Sub() ShowPage(m_PageIndex - 1)
         AddHandler m_NextButton.Click, Sub() ShowPage(m_PageIndex + 1)
         Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 40, .FlowDirection = FlowDirection.RightToLeft}
-        buttons.Controls.AddRange({m_AbortButton, New Button With {.Text = "Continue", .DialogResult = DialogResult.OK},
+        buttons.Controls.AddRange({m_AbortButton, New Button With {.Text = "Continue", .DialogResult = DialogResult.OK, .TabIndex = 0},
                                    m_NextButton, m_PreviousButton, m_PageLabel})
         Controls.AddRange({m_Picture, m_Description, buttons})
     End Sub

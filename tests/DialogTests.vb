@@ -65,15 +65,15 @@ Public Class DialogTests
     <Fact>
     Public Sub PermanentDisplayIsUpdatedFromTheMacroThreadAndClosed()
         Dim app = NewMaestro("global g_ApplicationAborted = False", "local l_text_to_display = Washing beads")
-        Run(app, "run LEX_ShowPermanentDisplayWithSingleLineText")
-        Dim f = Shown(Of LEXdlg_Work_dialog)()
-        Assert.Equal("Washing beads", OnFormThread(f, Function() f.LEXrtb_workDlg_Textpane_Upper.Text.Trim()))
-        Assert.Empty(OnFormThread(f, Function() Visible(f)))
-        ' The update comes from this thread, so it must be passed to the dialog's thread.
+        ' The display is up when the macro returns, so the update can follow at once. It comes from
+        ' this thread, so it must be passed to the dialog's thread.
         Dim check As Boolean = Control.CheckForIllegalCrossThreadCalls
         Control.CheckForIllegalCrossThreadCalls = True
-        Run(app, "local l_text_to_display = Step 2 of 5", "run LEX_UpdateLowerDialogBoxWithText")
+        Run(app, "run LEX_ShowPermanentDisplayWithSingleLineText", "local l_text_to_display = Step 2 of 5", "run LEX_UpdateLowerDialogBoxWithText")
         Control.CheckForIllegalCrossThreadCalls = check
+        Dim f = Application.OpenForms.OfType(Of LEXdlg_Work_dialog)().Single(Function(w) w.Visible)
+        Assert.Equal("Washing beads", OnFormThread(f, Function() f.LEXrtb_workDlg_Textpane_Upper.Text.Trim()))
+        Assert.Empty(OnFormThread(f, Function() Visible(f)))
         Assert.Contains("Step 2 of 5", OnFormThread(f, Function() f.LEXrtb_workDlg_Textpane_Lower.Text))
         Run(app, "run LEX_ClosePermanentDisplay")
         For i As Integer = 1 To 100
@@ -87,12 +87,16 @@ Public Class DialogTests
     <Fact>
     Public Sub InitialDialogShowsPhaseAndRelease()
         Dim app = NewMaestro("global g_ApplicationAborted = False")
+        Dim focused As String = Nothing
         WhenShown(Of LEXdlg_Initial_dialog)(Sub(f)
                                                 Assert.Equal("Release V2 2015-04-06a", f.lbl_ReleaseID.Text)
                                                 Assert.Contains(FindAll(Of Label)(f), Function(l) l.Text = "Phase 1: PrePCR")
+                                                focused = f.ActiveControl.Text
                                                 Click(f, "Continue")
                                             End Sub)
         Run(app, "run LEX_ShowInitialDialog")
+        ' Enter presses the focused button.
+        Assert.Equal("Continue", focused)
         Assert.Equal(False, app.GetGlobalVariableValue("g_ApplicationAborted"))
     End Sub
 
@@ -188,6 +192,14 @@ Public Class DialogTests
     End Sub
 
     <Fact>
+    Public Sub ShowTimeWithATimerThatIsNotANumberRaisesAndAborts()
+        Dim app = NewMaestro("global g_ApplicationAborted = False", "global g_TimerWait = True", "global g_IncubationTimer = abc",
+                             "run ShowTime", "run SetWaitTimer")
+        Assert.Equal({"-9999 Maestro::ShowTime:  Unable to retrieve global variable: g_IncubationTimer."}, app.Errors)
+        Assert.Equal(True, app.GetGlobalVariableValue("g_ApplicationAborted"))
+    End Sub
+
+    <Fact>
     Public Sub BeadCaptureTimeWithoutWaitIsStopped()
         Dim app = NewMaestro("global g_ApplicationAborted = False", "global g_TimerWait = False", "global g_IncubationTimer = 60")
         Run(app, "run ShowBeadCaptureTime", "run SetWaitTimer")
@@ -224,9 +236,11 @@ Public Class DialogTests
     <Fact>
     Public Sub StartScreenNamesApplicationAndAbortAborts()
         Dim app = NewMaestro("global g_ApplicationAborted = False", "global g_ApplicationName = ", "application TruSeq Demo")
+        Dim focused As String = Nothing
         For Each button As String In {"Start", "Abort"}
             WhenShown(Of frmDeckSetup)(Sub(f)
                                            Assert.Contains(FindAll(Of Label)(f), Function(l) l.Text = "TruSeq Demo")
+                                           focused = f.ActiveControl.Text
                                            Click(f, button)
                                        End Sub)
             Run(app, "run InitialApplicatiomImageSetup")
@@ -234,15 +248,18 @@ Public Class DialogTests
             Assert.Equal(button = "Abort", app.GetGlobalVariableValue("g_ApplicationAborted"))
         Next
         Assert.Equal({"-9999 Startup Screen: User has Aborted"}, app.Errors)
+        Assert.Equal("Start", focused)
     End Sub
 
     <Fact>
     Public Sub UserScreenShowsPagesAndAbortAborts()
         Dim app = NewMaestro("global g_ApplicationAborted = False", "global g_IsSunkenDeckNGS = False", "global g_ApplicationName = TruSeq",
                              "global g_ScreenName = Deck1", "global g_ThisApplicationScreensPath = " & MakeScreens())
+        Dim focused As String = Nothing
         For Each button As String In {"Continue", "Abort"}
             WhenShown(Of frmDeckSetupScreen)(Sub(f)
                                                  Assert.Equal("TruSeq", f.Text)
+                                                 focused = f.ActiveControl.Text
                                                  AssertPage(f, 2)
                                                  Click(f, "Next")
                                                  Click(f, "Previous")
@@ -253,6 +270,7 @@ Public Class DialogTests
             Assert.Equal(button = "Abort", app.GetGlobalVariableValue("g_ApplicationAborted"))
         Next
         Assert.Empty(app.Errors)
+        Assert.Equal("Continue", focused)
         ' A screen without a folder is an error that aborts.
         Run(app, "global g_ApplicationAborted = False", "global g_ScreenName = Missing", "run ShowUserScreen")
         Assert.Equal(True, app.GetGlobalVariableValue("g_ApplicationAborted"))
