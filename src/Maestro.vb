@@ -759,7 +759,7 @@ Public NotInheritable Class Maestro
     Public Sub LEX_UpdateLowerDialogBoxWithText()
         Dim text As String = CStr(Me.GetLocalVariableValue("l_text_to_display"))
         Dim formatedText As String = "{\rtf1 \line \line {\pard \fs30 \qc " & text & "\par}}"
-        If Not workDialog.IsDisposed Then
+        If workDialog IsNot Nothing AndAlso Not workDialog.IsDisposed Then
             workDialog.SetTextOfLowerRTFBox(formatedText)
         End If
     End Sub
@@ -1059,19 +1059,20 @@ Public NotInheritable Class Maestro
                     Next
                 End If
             Next worksheetCounter
+        Catch ex As Exception
+            RaiseErrorFromVSTA(1001, "Maestro:ReadParametersFromWorkbookToGlobalVariables", _
+                   "Problems reading Excel workbook '" & workbookFileName & "': " & ex.Message)
+        Finally
             'restore the thread culture
             Threading.Thread.CurrentThread.CurrentCulture = ci
 
             'Tell the OS that your automation server is shutting down
-            oExcel.Quit()
+            If oExcel IsNot Nothing Then oExcel.Quit()
 
             'Disconnect Visual Basic application from automation server.
             oExcel = Nothing
             oBook = Nothing
             oSheets = Nothing
-        Catch ex As Exception
-            RaiseErrorFromVSTA(1001, "Maestro:ReadParametersFromWorkbookToGlobalVariables", _
-                   "Problems reading Excel workbook '" & workbookFileName & "': " & ex.Message)
         End Try
 
     End Sub
@@ -1286,7 +1287,7 @@ Public NotInheritable Class Maestro
 
 
             m_BarcodeIndex = objIndex.ReadIndexWorkbook(strIndexFileName, IndexArrayTable)
-            If m_BarcodeIndex.MaxBarcodeIndex = 0 Then
+            If m_BarcodeIndex IsNot Nothing AndAlso m_BarcodeIndex.MaxBarcodeIndex = 0 Then
                 Me.SetGlobalVariableValue("g_ApplicationAborted", True)
                 RaiseErrorFromVSTA(-9999, "Maestro::ReadDNABarcodeIndex", _
                      " Unable to read barcode index spreadsheet. Please verify that the index sheet specified by the variable g_IndexWorkSheet matches the one in the workbook.")
