@@ -619,7 +619,7 @@ Public NotInheritable Class Maestro
     End Sub
     Public Sub LEX_ShowDialogWorkbookSummary()
 
-        workDialog = New LexDlg_Work_dialog(Me)
+        workDialog = New LEXdlg_Work_dialog(Me)
 
         workDialog.ContinueButtonVisibility = True
         workDialog.CancelButtonVisibility = True
@@ -716,7 +716,7 @@ Public NotInheritable Class Maestro
     End Sub
 
     Public Sub LEX_ShowInitialDialog()
-        initialDialog = New LexDlg_Initial_dialog("Phase 1: PrePCR")
+        initialDialog = New LEXdlg_Initial_dialog("Phase 1: PrePCR")
         initialDialog.lbl_ReleaseID.Text = ReleaseID_String
         initialDialog.ShowDialog()
         Call CheckDialogResult(initialDialog)
@@ -724,7 +724,7 @@ Public NotInheritable Class Maestro
     End Sub
 
     Private Sub LEX_ShowClosingDialog(ByVal messageUpper As String, ByVal messageLower As String)
-        workDialog = New LexDlg_Work_dialog(Me)
+        workDialog = New LEXdlg_Work_dialog(Me)
         ' Indicate which buttons should be displayed.
         ' If true then display.  If false then do not display.
         workDialog.ContinueButtonVisibility = True
@@ -769,7 +769,7 @@ Public NotInheritable Class Maestro
     End Sub
 
     Private Sub LEX_ShowDialogWithSingleLineTextFromString(ByVal text As String, ByVal isContinueButtonVisible As Boolean)
-        workDialog = New LexDlg_Work_dialog(Me)
+        workDialog = New LEXdlg_Work_dialog(Me)
         ' Indicate which buttons should be displayed.
         ' If true then display.  If false then do not display.
         workDialog.ContinueButtonVisibility = isContinueButtonVisible
@@ -794,7 +794,7 @@ Public NotInheritable Class Maestro
     End Sub
 
     Public Sub LEX_ShowPicturePresentationDialog()
-        picturePresentationDialog = New LexDlg_Picture_presentation_dialog(Me)
+        picturePresentationDialog = New LEXdlg_Picture_presentation_dialog(Me)
         picturePresentationDialog.ShowDialog()
         Call CheckDialogResult(picturePresentationDialog)
         picturePresentationDialog.Dispose()
@@ -806,7 +806,7 @@ Public NotInheritable Class Maestro
     ''' </summary>
     Public Sub LEX_ShowConfirmationDialog_StartRun()
         Dim DialogText As String = CStr(Me.GetLocalVariableValue("l_text_to_display"))
-        workDialog = New LexDlg_Work_dialog(Me)
+        workDialog = New LEXdlg_Work_dialog(Me)
         ' Indicate which buttons should be displayed.
         ' If true then display.  If false then do not display.
         workDialog.ContinueButtonVisibility = True
@@ -832,7 +832,7 @@ Public NotInheritable Class Maestro
     ''' </summary>
     Public Sub LEX_ShowInstructionDialog_SealPlate()
 
-        workDialog = New LexDlg_Work_dialog(Me)
+        workDialog = New LEXdlg_Work_dialog(Me)
         ' Indicate which buttons should be displayed.
         ' If true then display.  If false then do not display.
         workDialog.ContinueButtonVisibility = True
@@ -853,7 +853,7 @@ Public NotInheritable Class Maestro
 
     Public Sub LEX_ShowInstructionDialog_UnsealPlate()
 
-        workDialog = New LexDlg_Work_dialog(Me)
+        workDialog = New LEXdlg_Work_dialog(Me)
         ' Indicate which buttons should be displayed.
         ' If true then display.  If false then do not display.
         workDialog.ContinueButtonVisibility = True
