@@ -2450,9 +2450,9 @@ Public NotInheritable Class Maestro
 
     Public Sub VisionStoreSunkenDeck()
         Try
-            Dim file As Boolean = CBool(Me.GetGlobalVariableValue("g_VisionLogToDatabase"))
+            Dim logVisionsToDatabase As Boolean = CBool(Me.GetGlobalVariableValue("g_VisionLogToDatabase"))
 
-            _vExec.storeDiagnoseSunkenDeck(_currentDeckLocation, _visionFeatureResults, file)
+            _vExec.storeDiagnoseSunkenDeck(_currentDeckLocation, _visionFeatureResults, logVisionsToDatabase)
         Catch ex As Exception
             RaiseErrorFromVSTA(19, "Error in VisionStoreSunkenDeck()", ex.Message)
         End Try
@@ -2474,8 +2474,8 @@ Public NotInheritable Class Maestro
 
     Public Sub VisionStoreNotch()
         Try
-            Dim file As Boolean = CBool(Me.GetGlobalVariableValue("g_VisionLogToDatabase"))
-            _vExec.StoreNotch(_currentDeckLocation, _currentExpectedNotch, _visionFeatureResults, file)
+            Dim logVisionsToDatabase As Boolean = CBool(Me.GetGlobalVariableValue("g_VisionLogToDatabase"))
+            _vExec.StoreNotch(_currentDeckLocation, _currentExpectedNotch, _visionFeatureResults, logVisionsToDatabase)
         Catch ex As Exception
             RaiseErrorFromVSTA(21, "Error in VisionStoreNotch()", ex.Message)
         End Try
@@ -2484,9 +2484,9 @@ Public NotInheritable Class Maestro
     Public Sub VisionStoreHeight()
         Try
             Dim numExpectedStackedConsumables As Integer = GetStackedConsumablesAtLocation(_currentDeckLocation)
-            Dim file As Boolean = CBool(Me.GetGlobalVariableValue("g_VisionLogToDatabase"))
+            Dim logVisionsToDatabase As Boolean = CBool(Me.GetGlobalVariableValue("g_VisionLogToDatabase"))
 
-            _vExec.storeHeight(_currentDeckLocation, numExpectedStackedConsumables.ToString, _visionFeatureResults, file)
+            _vExec.storeHeight(_currentDeckLocation, numExpectedStackedConsumables.ToString, _visionFeatureResults, logVisionsToDatabase)
         Catch ex As Exception
             RaiseErrorFromVSTA(22, "Error in VisionStoreHeight()", ex.Message)
         End Try
@@ -2495,9 +2495,9 @@ Public NotInheritable Class Maestro
     Public Sub VisionStoreTips()
         Try
             Dim numStacks As String = "ALL"
-            Dim filename As Boolean = CBool(Me.GetGlobalVariableValue("g_VisionLogToDatabase"))
+            Dim logVisionsToDatabase As Boolean = CBool(Me.GetGlobalVariableValue("g_VisionLogToDatabase"))
 
-            _vExec.storeTips(_currentDeckLocation, numStacks, _visionFeatureResults, filename)
+            _vExec.storeTips(_currentDeckLocation, numStacks, _visionFeatureResults, logVisionsToDatabase)
         Catch ex As Exception
             RaiseErrorFromVSTA(23, "Error in VisionStoreTips()", ex.Message)
         End Try
