@@ -156,10 +156,8 @@ Public NotInheritable Class Maestro
             If deckNum <= num Then
                 ret = "A" & modnum
             ElseIf deckNum <= 10 Then
-                ret = modnum
                 ret = "B" & modnum
             ElseIf deckNum <= 15 Then
-                ret = modnum
                 ret = "C" & modnum
             Else
                 ret = "D" & modnum
@@ -2374,9 +2372,9 @@ Public NotInheritable Class Maestro
     Public Sub VisionCheckSimulationMode()
         Try
             If QueryMaestroProperty("SimulationMode", String.Empty) = "True" Then
-                SetGlobalVariableValue("g_VisionInSimMode", CInt(1))
+                SetGlobalVariableValue("g_VisionInSimMode", 1)
             Else
-                SetGlobalVariableValue("g_VisionInSimMode", CInt(0))
+                SetGlobalVariableValue("g_VisionInSimMode", 0)
             End If
         Catch ex As Exception
             RaiseErrorFromVSTA(16, "Error in VisionCheckSimulationMode()", ex.Message)
