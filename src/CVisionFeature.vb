@@ -11,7 +11,7 @@ Public Class CVisionFeature
     ''' <summary>The result per position, for Rec and SD; Nothing for the others.</summary>
     Public Property RR As CRecResult
     ''' <summary>
-    ''' A notch corner, a stack count or "tips"; for Rec and SD, the four positions' joined by "|".
+    ''' A notch corner, a stack count or "tips"; for Rec and SD, the four positions joined by "|".
     ''' </summary>
     Public Property Expected As String
     Public Property Seen As String

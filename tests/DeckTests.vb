@@ -1,6 +1,6 @@
 Imports Modified_TruSEQ_DNA_Library_PrepMacros.vbproj
 
-''' <summary>Issue 5: deck population per major step, the host layout it fills and the confirmation screen.</summary>
+''' <summary>Deck population per major step, the host layout it fills and the confirmation screen.</summary>
 Public Class DeckTests
     ''' <summary>A Maestro with two major steps initialized, at major step 1.</summary>
     Private Shared Function Initialized(ParamArray lines() As String) As Maestro

@@ -1,7 +1,7 @@
 Imports Modified_TruSEQ_DNA_Library_PrepMacros.vbproj
 
 ''' <summary>
-''' Issue 7: reserved tip boxes. Tip boxes (58.5 high) stand in A1 to C1, taught at Z -200, so their
+''' Reserved tip boxes. Tip boxes (58.5 high) stand in A1 to C1, taught at Z -200, so their
 ''' tops are at -141.5; D1 is empty. Row 2 tops: A2 BioRad96PCR -180 + 16.1 = -163.9, B2 DeepWell96
 ''' -180 + 44 = -136 (above -137), C2 DeepWell96 on a raised position -120 + 44 = -76 (above -82),
 ''' D2 Reservoir4Well -180 + 31.4 = -148.6.
